@@ -19,6 +19,13 @@ Public Class Browser
         Return Receive(client.GetAsync(path).Result)
     End Function
 
+    ''' <summary>The value that a field of the form holds now, as the browser would send it.</summary>
+    Public Function Field(ByVal name As String) As String
+        Dim value As String = Nothing
+        FormFields().TryGetValue(name, value)
+        Return value
+    End Function
+
     ''' <summary>Presses a submit button after setting the fields given as name, value pairs (Nothing unticks a box).</summary>
     Public Function Click(ByVal button As String, ByVal ParamArray changes() As String) As String
         Dim fields As Dictionary(Of String, String) = FormFields()
@@ -57,7 +64,7 @@ Public Class Browser
             If name = "" OrElse type = "submit" OrElse (type = "checkbox" AndAlso Not input.Value.Contains("checked")) Then Continue For
             fields(name) = Attribute(input.Value, "value")
         Next
-        For Each list As Match In Regex.Matches(Html, "<select[^>]*name=""([^""]*)""[^>]*>(.*?)</select>", RegexOptions.Singleline)
+        For Each list As Match In Lists()
             Dim options As MatchCollection = Regex.Matches(list.Groups(2).Value, "<option[^>]*>")
             Dim chosen = options.Cast(Of Match)().FirstOrDefault(Function(o) o.Value.Contains("selected"))
             If chosen Is Nothing AndAlso options.Count > 0 Then chosen = options(0)
@@ -67,6 +74,16 @@ Public Class Browser
             fields(area.Groups(1).Value) = WebUtility.HtmlDecode(area.Groups(2).Value)
         Next
         Return fields
+    End Function
+
+    ''' <summary>The values that a list offers.</summary>
+    Public Function Options(ByVal list As String) As List(Of String)
+        Dim items As String = Lists().Cast(Of Match)().Single(Function(l) l.Groups(1).Value = list).Groups(2).Value
+        Return Regex.Matches(items, "<option[^>]*>").Select(Function(o) Attribute(o.Value, "value")).ToList()
+    End Function
+
+    Private Function Lists() As MatchCollection
+        Return Regex.Matches(Html, "<select[^>]*name=""([^""]*)""[^>]*>(.*?)</select>", RegexOptions.Singleline)
     End Function
 
     Private Shared Function Attribute(ByVal tag As String, ByVal name As String) As String
