@@ -1,7 +1,7 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ValreMex._Default" %>
 <!DOCTYPE html>
 <html>
-<head><title>ValreMex</title></head>
+<head><meta charset="utf-8" /><title>ValreMex</title></head>
 <body>
   <form id="form1" runat="server">
     <h1>ValreMex</h1>

@@ -1,7 +1,7 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ValreMex.ExchangeRateCurrency" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>Currencies</title></head>
+<head id="Head1" runat="server"><meta charset="utf-8" /><title>Currencies</title></head>
 <body>
   <form id="form1" runat="server">
     <h1>Currencies</h1>

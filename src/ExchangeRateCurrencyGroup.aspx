@@ -1,7 +1,7 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ValreMex.ExchangeRateCurrencyGroup" %>
 <!DOCTYPE html>
 <html>
-<head id="Head1" runat="server"><title>Exchange groups</title></head>
+<head id="Head1" runat="server"><meta charset="utf-8" /><title>Exchange groups</title></head>
 <body>
   <form id="form1" runat="server">
     <h1>Exchange groups</h1>
