@@ -30,7 +30,9 @@ dotnet build "$root/src/ValreMex.vbproj" -nologo -v q
 
 mkdir -p "$run"
 pkill -f fastcgi-mono-server4 || true
-[ -f "$run/nginx.pid" ] && nginx -c "$run/nginx.conf" -s stop 2>/dev/null || true
+if [ -f "$run/nginx.pid" ]; then nginx -c "$run/nginx.conf" -s stop 2>/dev/null || rm -f "$run/nginx.pid"; fi
+# The old host must let go of its ports before the new one binds them.
+for _ in $(seq 150); do pgrep -f fastcgi-mono-server4 >/dev/null || [ -f "$run/nginx.pid" ] || break; sleep 0.2; done
 cat > "$run/nginx.conf" <<CONF
 pid $run/nginx.pid;
 error_log $run/nginx-error.log;
@@ -51,7 +53,7 @@ http {
 }
 CONF
 setsid fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:9000 >"$run/mono.log" 2>&1 </dev/null &
-sleep 1
 nginx -c "$run/nginx.conf"
 for _ in $(seq 120); do curl -sf -o /dev/null "http://127.0.0.1:$port/Default.aspx" && break; sleep 1; done
+curl -sf -o /dev/null "http://127.0.0.1:$port/Default.aspx" || { tail -n 20 "$run/mono.log" "$run/nginx-error.log"; exit 1; }
 echo "ValreMex is at http://127.0.0.1:$port/"
