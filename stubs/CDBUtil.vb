@@ -11,13 +11,19 @@ Namespace POSMySQL.POSControl
     Public Class CDBUtil
         <ThreadStatic> Private Shared connections As Dictionary(Of String, MySqlConnection)
 
+        Private Shared ReadOnly Property Setting As String
+            Get
+                Return ConfigurationManager.ConnectionStrings("ValreMex").ConnectionString
+            End Get
+        End Property
+
         Public Function EstablishConnection() As MySqlConnection
-            Return Connect(ConfigurationManager.ConnectionStrings("ValreMex").ConnectionString)
+            Return Connect(Setting)
         End Function
 
         ''' <summary>Opens the named database on the named server, with the account of the setting.</summary>
         Public Function EstablishConnection(ByVal ipaddress As String, ByVal databasename As String) As MySqlConnection
-            Dim builder As New MySqlConnectionStringBuilder(ConfigurationManager.ConnectionStrings("ValreMex").ConnectionString)
+            Dim builder As New MySqlConnectionStringBuilder(Setting)
             builder.Server = ipaddress
             builder.Database = databasename
             Return Connect(builder.ConnectionString)

@@ -42,9 +42,7 @@ Public Class SyncTests
         browser.Click("btnSynMaster", "chkMember", "on")
         Assert.Contains(brand & ": Done.", browser.Field("txtResultText"))
         Assert.Equal(memberTables, Tables(brand))
-        Using cnn = Db.Connect(brand), cmd As New MySql.Data.MySqlClient.MySqlCommand("SELECT membername FROM members WHERE memberid=" & memberId, cnn)
-            Assert.Equal("Member" & tag, CStr(cmd.ExecuteScalar()))
-        End Using
+        Assert.Equal("Member" & tag, CStr(Db.Scalar("SELECT membername FROM " & brand & ".members WHERE memberid=@p0", memberId)))
         Assert.Equal(1L, Db.Scalar("SELECT COUNT(*) FROM actiondatalog WHERE ActionType=7 AND ActionNote LIKE @p0", "%" & brand & ": Done.%"))
     End Sub
 
