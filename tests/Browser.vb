@@ -55,6 +55,14 @@ Public Class Browser
         Return Html
     End Function
 
+    ''' <summary>Loads every image that the page shows, its src resolved against the page's address as a browser resolves it.</summary>
+    Public Sub LoadImages()
+        For Each img As Match In Regex.Matches(Html, "<img[^>]*\ssrc=""([^""]*)""")
+            Dim response As HttpResponseMessage = client.GetAsync(New Uri(address, WebUtility.HtmlDecode(img.Groups(1).Value))).Result
+            Assert.True(response.IsSuccessStatusCode AndAlso response.Content.Headers.ContentType.MediaType.StartsWith("image/"), img.Value & " did not load")
+        Next
+    End Sub
+
     ''' <summary>The form's fields as the browser would send them before any change.</summary>
     Private Function FormFields() As Dictionary(Of String, String)
         Dim fields As New Dictionary(Of String, String)

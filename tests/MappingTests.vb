@@ -19,12 +19,14 @@ Public Class MappingTests
         browser.Open("MappingDatabaseBrand.aspx")
         browser.Click("btAdd", "txtDept", "C" & tag, "txtFACI", "Brand" & tag, "txtWHLO", "127.0.0.1", "txtORTP", "db" & tag, "ddlShop", "0")
         Assert.Matches("crossbl.gif"" ></td><td>C" & tag & "</td><td>Brand" & tag & "</td><td>127.0.0.1</td><td>db" & tag & "</td>", browser.Html)
+        browser.LoadImages()
 
         browser.Open("MappingDatabaseBrand.aspx?action=1&id=" & BrandId())
         Assert.Equal({"C" & tag, "Brand" & tag, "127.0.0.1", "db" & tag, "0"},
                      {browser.Field("txtDept"), browser.Field("txtFACI"), browser.Field("txtWHLO"), browser.Field("txtORTP"), browser.Field("ddlShop")})
         browser.Click("btUpdate", "txtFACI", "New" & tag, "ddlShop", "1")
         Assert.Matches("checkbl.gif"" ></td><td>C" & tag & "</td><td>New" & tag & "</td>", browser.Html)
+        browser.LoadImages()
 
         browser.Open("MappingDatabaseBrand.aspx?action=1&id=" & BrandId())
         Assert.Equal("1", browser.Field("ddlShop"))
@@ -81,5 +83,8 @@ Public Class MappingTests
         browser.Change("ddlGroupMaterials", CStr(id + 1))
         Assert.Equal({CStr(id + 2)}, browser.Options("ddlDeptMaterials"))
         Assert.Equal({"D" & tag, Nothing}, {browser.Field("hdf_p_0"), browser.Field("hdf_p_1")})
+
+        browser.Change("ddlGroupMaterials", "-1")
+        Assert.Subset(New HashSet(Of String)(browser.Options("ddlDeptMaterials")), New HashSet(Of String)({CStr(id), CStr(id + 1), CStr(id + 2)}))
     End Sub
 End Class
