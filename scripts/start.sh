@@ -31,8 +31,12 @@ dotnet build "$root/src/ValreMex.vbproj" -nologo -v q
 mkdir -p "$run"
 pkill -f fastcgi-mono-server4 || true
 if [ -f "$run/nginx.pid" ]; then nginx -c "$run/nginx.conf" -s stop 2>/dev/null || rm -f "$run/nginx.pid"; fi
-# The old host must let go of its ports before the new one binds them.
-for _ in $(seq 150); do pgrep -f fastcgi-mono-server4 >/dev/null || [ -f "$run/nginx.pid" ] || break; sleep 0.2; done
+# The old host must let go of its ports before the new one binds them; the FastCGI connections it
+# closed hold port 9000 (2328 in /proc/net/tcp) in TIME-WAIT (06) for up to a minute.
+for _ in $(seq 350); do
+  pgrep -f fastcgi-mono-server4 >/dev/null || [ -f "$run/nginx.pid" ] || grep -Eq '^ *[0-9]+: [0-9A-F]+:2328 [0-9A-F:]+ 06 ' /proc/net/tcp || break
+  sleep 0.2
+done
 cat > "$run/nginx.conf" <<CONF
 pid $run/nginx.pid;
 error_log $run/nginx-error.log;
