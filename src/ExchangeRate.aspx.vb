@@ -75,7 +75,7 @@ Partial Class ExchangeRate
             End If
 
         Catch ex As Exception
-
+            ResultMsg.InnerText = ex.Message
         End Try
 
     End Sub
@@ -207,7 +207,7 @@ Partial Class ExchangeRate
         dtCurrencyInfo = objDB.List(strWhere, objCnn)
         Return dtCurrencyInfo
     End Function
-    Function InsertCurrencyInfo(ByVal groupId As Integer, ByVal currencyId As Integer, ByVal exchangeRate As Decimal, ByVal ratio As Decimal) As Boolean
+    Function InsertCurrencyInfo(ByVal groupId As Integer, ByVal currencyId As Integer, ByVal exchangeRate As Decimal, ByVal ratio As Decimal, ByRef ErrMsg As String) As Boolean
         Dim sqlString As String = ""
         Try
             ' Stored before the SQL runs, so the group is remembered even if the insert fails.
@@ -216,11 +216,13 @@ Partial Class ExchangeRate
             objDB.sqlExecute(sqlString, objCnn)
             Return True
         Catch ex As Exception
-            ' Any failure is reported only as False; the caller then stays on the page.
+            ' A failure returns False with its reason in ErrMsg; the caller then stays on the page
+            ' and shows it.
+            ErrMsg = Server.HtmlEncode(ex.Message)
             Return False
         End Try
     End Function
-    Function UpdateCurrencyInfo(ByVal groupId As Integer, ByVal currencyId As Integer, ByVal exchangeRate As Decimal, ByVal ratio As Decimal) As Boolean
+    Function UpdateCurrencyInfo(ByVal groupId As Integer, ByVal currencyId As Integer, ByVal exchangeRate As Decimal, ByVal ratio As Decimal, ByRef ErrMsg As String) As Boolean
         Dim sqlString As String = ""
         Try
             Session("crrGroupId") = groupId
@@ -228,6 +230,7 @@ Partial Class ExchangeRate
             objDB.sqlExecute(sqlString, objCnn)
             Return True
         Catch ex As Exception
+            ErrMsg = Server.HtmlEncode(ex.Message)
             Return False
         End Try
     End Function
@@ -257,7 +260,7 @@ Partial Class ExchangeRate
             ResultMsg.InnerHtml = "Please check currency name."
             Exit Sub
         End If
-        If InsertCurrencyInfo(CInt(ddlGroupName.SelectedValue), CInt(ddlCurrencyName.SelectedValue), CDec(txtExchangeRate.Text), CDec(txtRatio.Text)) = False Then
+        If InsertCurrencyInfo(CInt(ddlGroupName.SelectedValue), CInt(ddlCurrencyName.SelectedValue), CDec(txtExchangeRate.Text), CDec(txtRatio.Text), sqlString) = False Then
             ResultMsg.InnerHtml = sqlString
             Exit Sub
         Else
@@ -293,7 +296,7 @@ Partial Class ExchangeRate
             ResultMsg.InnerHtml = "Please check currency name."
             Exit Sub
         End If
-        If UpdateCurrencyInfo(CInt(ddlGroupName.SelectedValue), CInt(ddlCurrencyName.SelectedValue), CDec(txtExchangeRate.Text), CDec(txtRatio.Text)) = False Then
+        If UpdateCurrencyInfo(CInt(ddlGroupName.SelectedValue), CInt(ddlCurrencyName.SelectedValue), CDec(txtExchangeRate.Text), CDec(txtRatio.Text), sqlString) = False Then
             ResultMsg.InnerHtml = sqlString
             Exit Sub
         Else
@@ -313,12 +316,21 @@ Partial Class ExchangeRate
                     mainCurrentcy = CStr(dtMainCurrency.Rows(0).Item("currencyname"))
                 End If
             End If
-            getCurrency(CInt(ddlGroupName.SelectedValue))
+            ' Edit mode keeps only the edited currency, and only while the chosen group has a rate
+            ' for it; otherwise the list holds only the placeholder, which Update rejects.
+            If Request.QueryString("action") = 1 Then
+                GetCurrencyNameInfo(If(GetCurrencyInfo(CInt(ddlGroupName.SelectedValue), CInt(Request.QueryString("id"))).Rows.Count > 0, CInt(Request.QueryString("id")), 0))
+            Else
+                getCurrency(CInt(ddlGroupName.SelectedValue))
+            End If
             ShowReport()
         Catch ex As Exception
 
         End Try
 
 
+    End Sub
+    Private Sub ExchangeRate_Unload(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Unload
+        objCnn.Close()
     End Sub
 End Class

@@ -34,7 +34,7 @@ Public Class ExchangeRateCurrency
                 End If
             End If
         Catch ex As Exception
-
+            ResultMsg.InnerText = ex.Message
         End Try
     End Sub
 
@@ -79,7 +79,7 @@ Public Class ExchangeRateCurrency
         Return oDtb
     End Function
 
-    Function InsertCurrencyInfo(currencyName As String, currencyShortName As String, countryName As String, Ordering As Integer) As Boolean
+    Function InsertCurrencyInfo(currencyName As String, currencyShortName As String, countryName As String, Ordering As Integer, ByRef ErrMsg As String) As Boolean
         Dim strSQL As String = ""
         Dim oDtb As New DataTable
         Dim CurrencyId As Integer = 0
@@ -99,29 +99,31 @@ Public Class ExchangeRateCurrency
 
             strSQL = "INSERT INTO ExchangeRate_Currency(CurrencyID,CurrencyName,CurrencyShortName,CountryName,Ordering)VALUES(" & CurrencyId & ",@currencyname,@currencyshortname,@countryname," & Ordering & ");"
             Using cmd As New MySqlCommand(strSQL, objCnn)
-                cmd.Parameters.AddWithValue("@currencyname", currencyName.Replace("'", ""))
-                cmd.Parameters.AddWithValue("@currencyshortname", currencyShortName.Replace("'", ""))
-                cmd.Parameters.AddWithValue("@countryname", countryName.Replace("'", ""))
+                cmd.Parameters.AddWithValue("@currencyname", currencyName)
+                cmd.Parameters.AddWithValue("@currencyshortname", currencyShortName)
+                cmd.Parameters.AddWithValue("@countryname", countryName)
                 cmd.ExecuteNonQuery()
             End Using
             Return True
         Catch ex As Exception
+            ErrMsg = Server.HtmlEncode(ex.Message)
             Return False
         End Try
     End Function
 
-    Function UpdateCurrencyInfo(id As Integer, currencyName As String, currencyShortName As String, countryName As String, Ordering As Integer) As Boolean
+    Function UpdateCurrencyInfo(id As Integer, currencyName As String, currencyShortName As String, countryName As String, Ordering As Integer, ByRef ErrMsg As String) As Boolean
         Dim strSQL As String = ""
         Try
             strSQL = "update ExchangeRate_Currency set currencyname=@currencyname,currencyshortname=@currencyshortname,countryname=@countryname,ordering=" & Ordering & " where currencyid=" & id & ";"
             Using cmd As New MySqlCommand(strSQL, objCnn)
-                cmd.Parameters.AddWithValue("@currencyname", currencyName.Replace("'", ""))
-                cmd.Parameters.AddWithValue("@currencyshortname", currencyShortName.Replace("'", ""))
-                cmd.Parameters.AddWithValue("@countryname", countryName.Replace("'", ""))
+                cmd.Parameters.AddWithValue("@currencyname", currencyName)
+                cmd.Parameters.AddWithValue("@currencyshortname", currencyShortName)
+                cmd.Parameters.AddWithValue("@countryname", countryName)
                 cmd.ExecuteNonQuery()
             End Using
             Return True
         Catch ex As Exception
+            ErrMsg = Server.HtmlEncode(ex.Message)
             Return False
         End Try
     End Function
@@ -160,7 +162,7 @@ Public Class ExchangeRateCurrency
             txtOrdering.Focus()
             Exit Sub
         Else
-            If Not InsertCurrencyInfo(txtCurrencyName.Text, txtCurrencyShortName.Text, txtCountryName.Text, txtOrdering.Text) Then
+            If Not InsertCurrencyInfo(txtCurrencyName.Text, txtCurrencyShortName.Text, txtCountryName.Text, txtOrdering.Text, ErrMsg) Then
                 ResultMsg.InnerHtml = ErrMsg
             Else
                 Response.Redirect("ExchangeRateCurrency.aspx")
@@ -195,11 +197,15 @@ Public Class ExchangeRateCurrency
             txtOrdering.Focus()
             Exit Sub
         Else
-            If Not UpdateCurrencyInfo(Request.QueryString("id"), txtCurrencyName.Text, txtCurrencyShortName.Text, txtCountryName.Text, txtOrdering.Text) Then
+            If Not UpdateCurrencyInfo(Request.QueryString("id"), txtCurrencyName.Text, txtCurrencyShortName.Text, txtCountryName.Text, txtOrdering.Text, ErrMsg) Then
                 ResultMsg.InnerHtml = ErrMsg
             Else
                 Response.Redirect("ExchangeRateCurrency.aspx")
             End If
         End If
+    End Sub
+
+    Private Sub ExchangeRateCurrency_Unload(sender As Object, e As EventArgs) Handles Me.Unload
+        objCnn.Close()
     End Sub
 End Class

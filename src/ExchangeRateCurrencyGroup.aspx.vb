@@ -50,7 +50,7 @@ Public Class ExchangeRateCurrencyGroup
 
             End If
         Catch ex As Exception
-
+            ResultMsg.InnerText = ex.Message
         End Try
     End Sub
 
@@ -120,7 +120,7 @@ Public Class ExchangeRateCurrencyGroup
         Return dt
     End Function
 
-    Public Function InsertCurrencyInfo(ByVal groupName As String, ByVal startDate As Date, ByVal toDate As Date, ByVal isMainCurrency As Integer) As Boolean
+    Public Function InsertCurrencyInfo(ByVal groupName As String, ByVal startDate As Date, ByVal toDate As Date, ByVal isMainCurrency As Integer, ByRef ErrMsg As String) As Boolean
         Dim strSQL As String = ""
         Dim dt As New DataTable
         Dim id As Integer = 0
@@ -139,24 +139,26 @@ Public Class ExchangeRateCurrencyGroup
             End If
 
 
-            strSQL = "INSERT INTO exchangerate_exchangegroup(ExchangeGroupID,ExchangeGroupName,MainCurrencyID,StartDate,EndDate,InsertDate,UpdateStaffID,UpdateDate) VALUES(" & id & ",'" & MySqlHelper.EscapeString(groupName.Replace("'", "")) & "'," & isMainCurrency & "," & Utilitys.FormatDate(startDate) & "," & Utilitys.FormatDate(toDate) & "," & Utilitys.FormatDate(Now) & "," & staffId & "," & Utilitys.FormatDate(Now) & ");"
+            strSQL = "INSERT INTO exchangerate_exchangegroup(ExchangeGroupID,ExchangeGroupName,MainCurrencyID,StartDate,EndDate,InsertDate,UpdateStaffID,UpdateDate) VALUES(" & id & ",'" & MySqlHelper.EscapeString(groupName) & "'," & isMainCurrency & "," & Utilitys.FormatDate(startDate) & "," & Utilitys.FormatDate(toDate) & "," & Utilitys.FormatDate(Now) & "," & staffId & "," & Utilitys.FormatDate(Now) & ");"
             objDB.sqlExecute(strSQL, objCnn)
 
             Return True
         Catch ex As Exception
+            ErrMsg = Server.HtmlEncode(ex.Message)
             Return False
         End Try
     End Function
 
-    Public Function UpdateCurrencyInfo(ByVal id As Integer, ByVal groupName As String, ByVal startDate As Date, ByVal toDate As Date, ByVal isMainCurrency As Integer) As Boolean
+    Public Function UpdateCurrencyInfo(ByVal id As Integer, ByVal groupName As String, ByVal startDate As Date, ByVal toDate As Date, ByVal isMainCurrency As Integer, ByRef ErrMsg As String) As Boolean
         Dim strSQL As String = ""
 
 
         Try
-            strSQL = "update exchangerate_exchangegroup set ExchangeGroupName='" & MySqlHelper.EscapeString(groupName.Replace("'", "")) & "',StartDate=" & Utilitys.FormatDate(startDate) & ",EndDate=" & Utilitys.FormatDate(toDate) & ",MainCurrencyID=" & isMainCurrency & ",UpdateStaffID=" & staffId & " where ExchangeGroupID=" & id & ";"
+            strSQL = "update exchangerate_exchangegroup set ExchangeGroupName='" & MySqlHelper.EscapeString(groupName) & "',StartDate=" & Utilitys.FormatDate(startDate) & ",EndDate=" & Utilitys.FormatDate(toDate) & ",MainCurrencyID=" & isMainCurrency & ",UpdateStaffID=" & staffId & " where ExchangeGroupID=" & id & ";"
             objDB.sqlExecute(strSQL, objCnn)
             Return True
         Catch ex As Exception
+            ErrMsg = Server.HtmlEncode(ex.Message)
             Return False
         End Try
     End Function
@@ -189,11 +191,12 @@ Public Class ExchangeRateCurrencyGroup
             date_startdate.InnerHtml = Utilitys.ShowDropDownListDate("date_startdate", "font_large_black", 2, startDate.Day, startDate.Month, startDate.Year, 1, 1, True, True, True, True)
             date_enddate.InnerHtml = Utilitys.ShowDropDownListDate("date_enddate", "font_large_black", 2, toDate.Day, toDate.Month, toDate.Year, 1, 1, True, True, True, True)
         Catch ex As Exception
-
+            ResultMsg.InnerHtml = "Please check date."
+            Exit Sub
         End Try
 
 
-        If Not InsertCurrencyInfo(txtCurrencyName.Text, startDate, toDate, ddlCurrency.SelectedValue) Then
+        If Not InsertCurrencyInfo(txtCurrencyName.Text, startDate, toDate, ddlCurrency.SelectedValue, strSQL) Then
             ResultMsg.InnerHtml = strSQL
         Else
             Response.Redirect("ExchangeRateCurrencyGroup.aspx")
@@ -230,13 +233,18 @@ Public Class ExchangeRateCurrencyGroup
             date_startdate.InnerHtml = Utilitys.ShowDropDownListDate("date_startdate", "font_large_black", 2, startDate.Day, startDate.Month, startDate.Year, 1, 1, True, True, True, True)
             date_enddate.InnerHtml = Utilitys.ShowDropDownListDate("date_enddate", "font_large_black", 2, toDate.Day, toDate.Month, toDate.Year, 1, 1, True, True, True, True)
         Catch ex As Exception
-
+            ResultMsg.InnerHtml = "Please check date."
+            Exit Sub
         End Try
 
-        If Not UpdateCurrencyInfo(Request.QueryString("id"), txtCurrencyName.Text, startDate, toDate, ddlCurrency.SelectedValue) Then
+        If Not UpdateCurrencyInfo(Request.QueryString("id"), txtCurrencyName.Text, startDate, toDate, ddlCurrency.SelectedValue, strSQL) Then
             ResultMsg.InnerHtml = strSQL
         Else
             Response.Redirect("ExchangeRateCurrencyGroup.aspx")
         End If
+    End Sub
+
+    Private Sub ExchangeRateCurrencyGroup_Unload(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Unload
+        objCnn.Close()
     End Sub
 End Class

@@ -25,7 +25,7 @@ Public Class MappingDatabaseBrand
                     ObjDT = GetBrandInfo(CInt(Request.QueryString("id")))
 
                     ' Row 0 must exist, meaning the id must match a brand that is not deleted.
-                    ' Otherwise this throws, the Catch below takes it, and the page shows neither
+                    ' Otherwise this throws, the Catch below shows why, and the page shows neither
                     ' the fields nor the list.
                     txtDept.Text = CStr(ObjDT.Rows(0).Item("brandcode"))
                     txtFACI.Text = CStr(ObjDT.Rows(0).Item("brandname"))
@@ -43,7 +43,7 @@ Public Class MappingDatabaseBrand
                 End If
             End If
         Catch ex As Exception
-
+            ResultMsg.InnerText = ex.Message
         End Try
     End Sub
 
@@ -107,44 +107,43 @@ Public Class MappingDatabaseBrand
     End Function
 
     ''' <summary>
-    ''' Any database error comes back as False rather than being thrown.
+    ''' Any database error comes back as False, with its reason in ErrMsg, rather than being thrown.
     ''' </summary>
-    Function InsertBrandInfo(ByVal code As String, ByVal name As String, ByVal ipaddress As String, ByVal databasename As String, ByVal activated As String) As Boolean
+    Function InsertBrandInfo(ByVal code As String, ByVal name As String, ByVal ipaddress As String, ByVal databasename As String, ByVal activated As String, ByRef ErrMsg As String) As Boolean
         Dim sqlStr As String = ""
         Try
             sqlStr = "INSERT into brand(brandcode,brandname,ipaddress,databasename,activated)VALUES(@code,@name,@ipaddress,@databasename,@activated);"
             Using objCmd As New MySqlCommand(sqlStr, objCnn)
                 objCmd.Parameters.AddWithValue("@code", code)
-                ' On insert the code is stored as typed, but apostrophes are removed from the
-                ' other text fields, so "Kid's" becomes "Kids". Update removes them from the code
-                ' too.
-                objCmd.Parameters.AddWithValue("@name", name.Replace("'", ""))
-                objCmd.Parameters.AddWithValue("@ipaddress", ipaddress.Replace("'", ""))
-                objCmd.Parameters.AddWithValue("@databasename", databasename.Replace("'", ""))
+                objCmd.Parameters.AddWithValue("@name", name)
+                objCmd.Parameters.AddWithValue("@ipaddress", ipaddress)
+                objCmd.Parameters.AddWithValue("@databasename", databasename)
                 objCmd.Parameters.AddWithValue("@activated", activated)
                 objCmd.ExecuteNonQuery()
             End Using
             Return True
         Catch ex As Exception
+            ErrMsg = Server.HtmlEncode(ex.Message)
             Return False
         End Try
     End Function
 
-    Function UpdateBrandInfo(ByVal id As Integer, ByVal code As String, ByVal name As String, ByVal ipaddress As String, ByVal databasename As String, ByVal activated As String) As Boolean
+    Function UpdateBrandInfo(ByVal id As Integer, ByVal code As String, ByVal name As String, ByVal ipaddress As String, ByVal databasename As String, ByVal activated As String, ByRef ErrMsg As String) As Boolean
         Dim sqlStr As String = ""
         Try
             sqlStr = "update brand set brandcode=@code,brandname=@name,ipaddress=@ipaddress,databasename=@databasename,activated=@activated where id=@id;"
             Using objCmd As New MySqlCommand(sqlStr, objCnn)
-                objCmd.Parameters.AddWithValue("@code", code.Replace("'", ""))
-                objCmd.Parameters.AddWithValue("@name", name.Replace("'", ""))
-                objCmd.Parameters.AddWithValue("@ipaddress", ipaddress.Replace("'", ""))
-                objCmd.Parameters.AddWithValue("@databasename", databasename.Replace("'", ""))
+                objCmd.Parameters.AddWithValue("@code", code)
+                objCmd.Parameters.AddWithValue("@name", name)
+                objCmd.Parameters.AddWithValue("@ipaddress", ipaddress)
+                objCmd.Parameters.AddWithValue("@databasename", databasename)
                 objCmd.Parameters.AddWithValue("@activated", activated)
                 objCmd.Parameters.AddWithValue("@id", id)
                 objCmd.ExecuteNonQuery()
             End Using
             Return True
         Catch ex As Exception
+            ErrMsg = Server.HtmlEncode(ex.Message)
             Return False
         End Try
     End Function
@@ -178,7 +177,7 @@ Public Class MappingDatabaseBrand
             Exit Sub
         End If
 
-        Dim status As Boolean = InsertBrandInfo(txtDept.Text, txtFACI.Text, txtWHLO.Text, txtORTP.Text, ddlShop.SelectedValue)
+        Dim status As Boolean = InsertBrandInfo(txtDept.Text, txtFACI.Text, txtWHLO.Text, txtORTP.Text, ddlShop.SelectedValue, ErrMsg)
         If status = False Then
             ResultMsg.InnerHtml = ErrMsg
         Else
@@ -221,13 +220,17 @@ Public Class MappingDatabaseBrand
 
         ' The form posts back to the same URL, so the query string still carries the id of the
         ' brand being edited.
-        Dim status As Boolean = UpdateBrandInfo(CInt(Request.QueryString("id")), txtDept.Text, txtFACI.Text, txtWHLO.Text, txtORTP.Text, ddlShop.SelectedValue)
+        Dim status As Boolean = UpdateBrandInfo(CInt(Request.QueryString("id")), txtDept.Text, txtFACI.Text, txtWHLO.Text, txtORTP.Text, ddlShop.SelectedValue, ErrMsg)
         If status = False Then
             ResultMsg.InnerHtml = ErrMsg
         Else
             Response.Redirect("MappingDatabaseBrand.aspx")
         End If
 
+    End Sub
+
+    Private Sub MappingDatabaseBrand_Unload(sender As Object, e As EventArgs) Handles Me.Unload
+        objCnn.Close()
     End Sub
 
 End Class

@@ -51,6 +51,10 @@ Partial Class MappingSupplierMaterialCode
             ddlDeptMaterials.DataValueField = "materialdeptid"
             ddlDeptMaterials.DataSource = dtMaterialDept
             ddlDeptMaterials.DataBind()
+        Else
+            ' A group with no departments offers only All, not the previous group's departments.
+            ddlDeptMaterials.Items.Clear()
+            ddlDeptMaterials.Items.Add(New ListItem("All", "-1"))
         End If
     End Sub
 

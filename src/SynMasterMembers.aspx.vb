@@ -43,7 +43,8 @@ Public Class SynMasterMembers
             For i = 0 To rs.Rows.Count - 1
                 Try
                     tmpcon = tmpdb.EstablishConnection(rs.Rows(i).Item("ipaddress"), rs.Rows(i).Item("databasename"))
-                    connString = tmpcon.ConnectionString & ";pwd=YOUR_DB_PASSWORD;"
+                    connString = tmpcon.ConnectionString
+                    tmpcon.Close()
 
                     mb = New MySql.Data.MySqlClient.MySqlBackup(connString)
                     mb.ImportInfo.FileName = fileName
@@ -75,7 +76,7 @@ Public Class SynMasterMembers
         Try
             'Export Member Data
             Dim connString As String
-            connString = objCnn.ConnectionString & ";pwd=YOUR_DB_PASSWORD;"
+            connString = objCnn.ConnectionString
 
             mb = New MySql.Data.MySqlClient.MySqlBackup(connString)
             mb.ExportInfo.FileName = fileName

@@ -40,7 +40,8 @@ Partial Class ValreMexs
             For i As Integer = 0 To dt.Rows.Count - 1
                 Try
                     shopConn = posDB.EstablishConnection(dt.Rows(i)("ipaddress"), dt.Rows(i)("databasename"))
-                    conn = shopConn.ConnectionString & ";pwd=YOUR_DB_PASSWORD;"
+                    conn = shopConn.ConnectionString
+                    shopConn.Close()
 
                     ' MySqlBackup opens its own connection from this string rather than using
                     ' shopConn.
@@ -70,7 +71,7 @@ Partial Class ValreMexs
     Private Function BackupTables(ByVal fileName As String, ByRef resultText As String) As Boolean
         Try
             Dim constr As String
-            constr = objCnn.ConnectionString & ";pwd=YOUR_DB_PASSWORD;"
+            constr = objCnn.ConnectionString
             mb = New MySqlBackup(constr)
             mb.ExportInfo.FileName = fileName
 

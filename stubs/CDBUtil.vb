@@ -1,7 +1,7 @@
 ' Stand-in for CDBUtil of the maker's POSMySQL library, which can't be had: opens MySQL
 ' connections from the "ValreMex" connection string in the site's Web.config and runs SQL on them.
-' Most pages never close the connection they get, so each thread keeps one open connection per
-' connection string and hands it out again, reopened if a page closed it or the server dropped it.
+' Each thread keeps one connection per connection string and hands it out again, reopened if a page
+' closed it or the server dropped it.
 Imports System.Collections.Generic
 Imports System.Configuration
 Imports System.Data

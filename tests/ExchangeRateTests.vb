@@ -33,14 +33,18 @@ Public Class ExchangeRateTests
         browser.Open("ExchangeRateCurrency.aspx?action=2&id=" & id)
         Assert.DoesNotContain("Dong" & tag, browser.Html)
         Assert.Equal(1, Db.Scalar("SELECT Deleted FROM exchangerate_currency WHERE CurrencyID=@p0", id))
+
+        browser.Open("ExchangeRateCurrency.aspx?action=1&id=" & id)
+        Assert.Contains(">There is no row at position 0.<", browser.Html)
     End Sub
 
     <Fact>
-    Public Sub CurrencyFormRejectsEachEmptyFieldAndANonNumericOrdering()
+    Public Sub CurrencyFormRejectsEachEmptyFieldANonNumericOrderingAndWhatTheDatabaseRefuses()
         Dim id As Integer = AddCurrency("Kip" & tag)
         Dim cases = {({"txtCurrencyName", ""}, "Please check currency name."), ({"txtCurrencyShortName", ""}, "Please check currency short name"),
                      ({"txtCountryName", ""}, "Please check country name."), ({"txtOrdering", ""}, "Please check ordering."),
-                     ({"txtOrdering", "abc"}, "Please check ordering.")}
+                     ({"txtOrdering", "abc"}, "Please check ordering."),
+                     ({"txtCurrencyShortName", New String("R"c, 21)}, "Data too long for column &#39;CurrencyShortName&#39; at row 1")}
         For Each button As String In {"btAdd", "btUpdate"}
             For Each c In cases
                 browser.Open(If(button = "btAdd", "ExchangeRateCurrency.aspx", "ExchangeRateCurrency.aspx?action=1&id=" & id))
@@ -81,13 +85,21 @@ Public Class ExchangeRateTests
     End Sub
 
     <Fact>
-    Public Sub GroupWithAnEmptyNameIsNotSaved()
+    Public Sub GroupWithAnEmptyNameAnImpossibleDateOrWhatTheDatabaseRefusesIsNotSaved()
         Dim currencyId As Integer = AddCurrency("Peso" & tag)
+        Dim id As Integer = AddGroup("Kept" & tag, currencyId)
         Dim before As Object = Db.Scalar("SELECT COUNT(*) FROM exchangerate_exchangegroup")
-        browser.Open("ExchangeRateCurrencyGroup.aspx")
-        browser.Click("btAdd", "txtCurrencyName", "", "ddlCurrency", CStr(currencyId))
-        Assert.Contains(">Please check group name.<", browser.Html)
+        Dim cases = {({"txtCurrencyName", ""}, "Please check group name."), ({"date_startdate_Day", "31"}, "Please check date."),
+                     ({"txtCurrencyName", New String("N"c, 101)}, "Data too long for column &#39;ExchangeGroupName&#39; at row 1")}
+        For Each button As String In {"btAdd", "btUpdate"}
+            For Each c In cases
+                browser.Open(If(button = "btAdd", "ExchangeRateCurrencyGroup.aspx", "ExchangeRateCurrencyGroup.aspx?action=1&id=" & id))
+                browser.Click(button, "txtCurrencyName", "New" & tag, "ddlCurrency", CStr(currencyId), "date_startdate_Month", "4", c.Item1(0), c.Item1(1))
+                Assert.Contains(">" & c.Item2 & "<", browser.Html)
+            Next
+        Next
         Assert.Equal(before, Db.Scalar("SELECT COUNT(*) FROM exchangerate_exchangegroup"))
+        Assert.Equal(New Date(Now.Year, 3, 5), Db.Scalar("SELECT StartDate FROM exchangerate_exchangegroup WHERE ExchangeGroupID=@p0", id))
     End Sub
 
     <Fact>
@@ -109,6 +121,12 @@ Public Class ExchangeRateTests
                      {browser.Field("ddlGroupName"), browser.Field("ddlCurrencyName"), browser.Field("txtExchangeRate"), browser.Field("txtRatio")})
         browser.Click("btUpdate", "txtExchangeRate", "36.25")
         Assert.Contains("(Rated" & tag & ")</td><td align=""right"">36.2500</td>", browser.Html)
+
+        Dim otherId As Integer = AddGroup("Other" & tag, mainId)
+        browser.Open("ExchangeRate.aspx?action=1&id=" & rateId & "&groupid=" & groupId)
+        browser.Change("ddlGroupName", CStr(otherId))
+        browser.Click("btUpdate", "txtExchangeRate", "40")
+        Assert.Contains(">Please check currency name.<", browser.Html)
     End Sub
 
     <Fact>
@@ -127,16 +145,22 @@ Public Class ExchangeRateTests
     End Sub
 
     <Fact>
-    Public Sub RateOrRatioThatIsNotANumberIsNotSaved()
+    Public Sub RateOrRatioThatIsNotANumberOrThatTheDatabaseRefusesIsNotSaved()
         Dim mainId As Integer = AddCurrency("Main" & tag)
         Dim rateId As Integer = AddCurrency("Rated" & tag)
         Dim groupId As Integer = AddGroup("Bad" & tag, mainId)
-        For Each c In {({"x", "1"}, "Please check ExchangeRate."), ({"1", "x"}, "Please check Ratio.")}
+        Dim tooLarge As String = "Out of range value for column &#39;ExchangeRate&#39; at row 1"
+        For Each c In {({"x", "1"}, "Please check ExchangeRate."), ({"1", "x"}, "Please check Ratio."), ({"100000000000000", "1"}, tooLarge)}
             browser.Open("ExchangeRate.aspx")
             browser.Change("ddlGroupName", CStr(groupId))
             browser.Click("btAdd", "ddlCurrencyName", CStr(rateId), "txtExchangeRate", c.Item1(0), "txtRatio", c.Item1(1))
             Assert.Contains(">" & c.Item2 & "<", browser.Html)
         Next
         Assert.Equal(0L, Db.Scalar("SELECT COUNT(*) FROM exchangerate_exchangetable WHERE ExchangeGroupID=@p0", groupId))
+
+        browser.Click("btAdd", "ddlCurrencyName", CStr(rateId), "txtExchangeRate", "1", "txtRatio", "1")
+        browser.Open("ExchangeRate.aspx?action=1&id=" & rateId & "&groupid=" & groupId)
+        browser.Click("btUpdate", "txtExchangeRate", "100000000000000")
+        Assert.Contains(">" & tooLarge & "<", browser.Html)
     End Sub
 End Class

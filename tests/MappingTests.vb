@@ -30,16 +30,19 @@ Public Class MappingTests
 
         browser.Open("MappingDatabaseBrand.aspx?action=1&id=" & BrandId())
         Assert.Equal("1", browser.Field("ddlShop"))
+        browser.Click("btUpdate", "txtDept", New String("C"c, 51))
+        Assert.Contains(">Data too long for column &#39;brandcode&#39; at row 1<", browser.Html)
         browser.Click("btCancel", "txtFACI", "Lost" & tag)
         Assert.Equal("New" & tag, CStr(Db.Scalar("SELECT brandname FROM brand WHERE id=@p0", BrandId())))
     End Sub
 
     <Fact>
-    Public Sub BrandWithAnEmptyFieldIsNotSaved()
-        For Each c In {("txtDept", "Please check code."), ("txtFACI", "Please check barnd name."), ("txtWHLO", "Please check IPAddress."), ("txtORTP", "Please check database.")}
+    Public Sub BrandWithAnEmptyFieldOrWhatTheDatabaseRefusesIsNotSaved()
+        For Each c In {("txtDept", "", "Please check code."), ("txtFACI", "", "Please check barnd name."), ("txtWHLO", "", "Please check IPAddress."), ("txtORTP", "", "Please check database."),
+                       ("txtDept", New String("C"c, 51), "Data too long for column &#39;brandcode&#39; at row 1")}
             browser.Open("MappingDatabaseBrand.aspx")
-            browser.Click("btAdd", "txtDept", "C", "txtFACI", "Brand" & tag, "txtWHLO", "127.0.0.1", "txtORTP", "db", c.Item1, "")
-            Assert.Contains(">" & c.Item2 & "<", browser.Html)
+            browser.Click("btAdd", "txtDept", "C", "txtFACI", "Brand" & tag, "txtWHLO", "127.0.0.1", "txtORTP", "db", c.Item1, c.Item2)
+            Assert.Contains(">" & c.Item3 & "<", browser.Html)
         Next
         Assert.Equal(0L, Db.Scalar("SELECT COUNT(*) FROM brand WHERE brandname LIKE @p0", "%" & tag))
     End Sub
