@@ -154,7 +154,7 @@ Public Class ExchangeRateCurrencyGroup
 
 
         Try
-            strSQL = "update exchangerate_exchangegroup set ExchangeGroupName='" & MySqlHelper.EscapeString(groupName) & "',StartDate=" & Utilitys.FormatDate(startDate) & ",EndDate=" & Utilitys.FormatDate(toDate) & ",MainCurrencyID=" & isMainCurrency & ",UpdateStaffID=" & staffId & " where ExchangeGroupID=" & id & ";"
+            strSQL = "update exchangerate_exchangegroup set ExchangeGroupName='" & MySqlHelper.EscapeString(groupName) & "',StartDate=" & Utilitys.FormatDate(startDate) & ",EndDate=" & Utilitys.FormatDate(toDate) & ",MainCurrencyID=" & isMainCurrency & ",UpdateStaffID=" & staffId & ",UpdateDate=" & Utilitys.FormatDate(Now) & " where ExchangeGroupID=" & id & ";"
             objDB.sqlExecute(strSQL, objCnn)
             Return True
         Catch ex As Exception
