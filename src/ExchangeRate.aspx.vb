@@ -17,7 +17,7 @@ Partial Class ExchangeRate
     ''' Column heading for the rate column in ShowReport. Set only by Page_Load's first load or by
     ''' the group change handler, and those paths must set it before ShowReport runs.
     ''' </summary>
-    Dim mainCurrentcy As String
+    Dim mainCurrency As String
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
@@ -49,7 +49,7 @@ Partial Class ExchangeRate
                     If dtMainCurrency.Rows.Count > 0 Then
                         If IsDBNull(dtMainCurrency.Rows(0).Item("currencyname")) = False Then
                             currencyInfo.InnerText = CStr(dtMainCurrency.Rows(0).Item("currencyname"))
-                            mainCurrentcy = CStr(dtMainCurrency.Rows(0).Item("currencyname"))
+                            mainCurrency = CStr(dtMainCurrency.Rows(0).Item("currencyname"))
                         End If
                     End If
                     ' ShowReport reads the selected group and the heading, so it must come after
@@ -67,7 +67,7 @@ Partial Class ExchangeRate
                     If dtMainCurrency.Rows.Count > 0 Then
                         If IsDBNull(dtMainCurrency.Rows(0).Item("currencyname")) = False Then
                             currencyInfo.InnerText = CStr(dtMainCurrency.Rows(0).Item("currencyname"))
-                            mainCurrentcy = CStr(dtMainCurrency.Rows(0).Item("currencyname"))
+                            mainCurrency = CStr(dtMainCurrency.Rows(0).Item("currencyname"))
                         End If
                     End If
                     ShowReport()
@@ -84,10 +84,10 @@ Partial Class ExchangeRate
     ''' item, which has value 0, and Add and Update reject that value.
     ''' </summary>
     Sub GetCurrencyNameInfo(ByVal Id As Integer)
-        Dim strWhere As String = ""
+        Dim strSQL As String = ""
         Dim dtCurrencyInfo As New DataTable
-        strWhere = "SELECT * FROM ExchangeRate_Currency WHERE deleted=0 AND CurrencyId=" & Id
-        dtCurrencyInfo = objDB.List(strWhere, objCnn)
+        strSQL = "SELECT * FROM ExchangeRate_Currency WHERE deleted=0 AND CurrencyId=" & Id
+        dtCurrencyInfo = objDB.List(strSQL, objCnn)
         ddlCurrencyName.DataTextField = "CurrencyName"
         ddlCurrencyName.DataValueField = "CurrencyID"
         ddlCurrencyName.DataSource = dtCurrencyInfo
@@ -103,18 +103,18 @@ Partial Class ExchangeRate
     ''' </summary>
     Sub getCurrency(ByVal groupId As Integer)
         Dim dtMainCurrency As DataTable
-        Dim strWhere As String = ""
+        Dim strSQL As String = ""
         Dim dt As New DataTable
         ' Stays 0 when the group has no main currency row.
-        Dim mainCurrentId As Integer = 0
+        Dim mainCurrencyId As Integer = 0
         dtMainCurrency = GetMainCurrencyInfo(groupId)
         If dtMainCurrency.Rows.Count > 0 Then
             If IsDBNull(dtMainCurrency.Rows(0).Item("MainCurrencyID")) = False Then
-                mainCurrentId = CInt(dtMainCurrency.Rows(0).Item("MainCurrencyID"))
+                mainCurrencyId = CInt(dtMainCurrency.Rows(0).Item("MainCurrencyID"))
             End If
         End If
-        strWhere = "SELECT * FROM exchangerate_currency WHERE deleted=0 AND CurrencyID NOT IN(SELECT CurrencyID FROM exchangerate_exchangetable WHERE ExchangeGroupID=" & groupId & ") AND CurrencyID <>" & mainCurrentId
-        dt = objDB.List(strWhere, objCnn)
+        strSQL = "SELECT * FROM exchangerate_currency WHERE deleted=0 AND CurrencyID NOT IN(SELECT CurrencyID FROM exchangerate_exchangetable WHERE ExchangeGroupID=" & groupId & ") AND CurrencyID <>" & mainCurrencyId
+        dt = objDB.List(strSQL, objCnn)
         ddlCurrencyName.DataTextField = "CurrencyName"
         ddlCurrencyName.DataValueField = "CurrencyID"
         ddlCurrencyName.DataSource = dt
@@ -126,10 +126,10 @@ Partial Class ExchangeRate
         End If
     End Sub
     Sub getGroupCurrency()
-        Dim strWhere As String = ""
+        Dim strSQL As String = ""
         Dim dt As New DataTable
-        strWhere = "SELECT * FROM exchangerate_exchangegroup"
-        dt = objDB.List(strWhere, objCnn)
+        strSQL = "SELECT * FROM exchangerate_exchangegroup"
+        dt = objDB.List(strSQL, objCnn)
         ddlGroupName.DataTextField = "ExchangeGroupName"
         ddlGroupName.DataValueField = "ExchangeGroupID"
         ddlGroupName.DataSource = dt
@@ -151,12 +151,12 @@ Partial Class ExchangeRate
     ''' main currency is unset or deleted. Callers check Rows.Count for that case.
     ''' </summary>
     Function GetMainCurrencyInfo(ByVal Id As Integer) As DataTable
-        Dim strWhere As String = ""
+        Dim strSQL As String = ""
         Dim dtCurrencyInfo As New DataTable
-        strWhere = "SELECT * FROM exchangerate_exchangegroup a INNER JOIN " & _
+        strSQL = "SELECT * FROM exchangerate_exchangegroup a INNER JOIN " & _
                    "exchangerate_currency b ON a.MainCurrencyID=b.CurrencyID AND b.Deleted=0 WHERE a.ExchangeGroupID=" & Id
 
-        dtCurrencyInfo = objDB.List(strWhere, objCnn)
+        dtCurrencyInfo = objDB.List(strSQL, objCnn)
         Return dtCurrencyInfo
     End Function
     Sub ShowReport()
@@ -167,7 +167,7 @@ Partial Class ExchangeRate
         ' Lists every rated currency of the selected group, leaving out deleted currencies.
         dt = GetCurrencyInfo(CInt(ddlGroupName.SelectedValue))
         code.Append("<table class=""blue"">")
-        code.Append("<tr><th>#</th><th></th><th>CurrencyName</th><th>" & mainCurrentcy & "</th><th>Edit</th></tr>")
+        code.Append("<tr><th>#</th><th></th><th>CurrencyName</th><th>" & mainCurrency & "</th><th>Edit</th></tr>")
         If dt.Rows.Count > 0 Then
 
             For i As Integer = 0 To dt.Rows.Count - 1
@@ -191,20 +191,20 @@ Partial Class ExchangeRate
 
     End Sub
     Function GetCurrencyInfo(ByVal groupId As Integer) As DataTable
-        Dim strWhere As String = ""
+        Dim strSQL As String = ""
         Dim dtCurrencyInfo As New DataTable
-        strWhere = "SELECT * FROM exchangerate_currency a INNER JOIN exchangerate_exchangetable b ON a.CurrencyID=b.CurrencyID AND a.deleted=0 WHERE b.ExchangeGroupID = " & groupId
-        dtCurrencyInfo = objDB.List(strWhere, objCnn)
+        strSQL = "SELECT * FROM exchangerate_currency a INNER JOIN exchangerate_exchangetable b ON a.CurrencyID=b.CurrencyID AND a.deleted=0 WHERE b.ExchangeGroupID = " & groupId
+        dtCurrencyInfo = objDB.List(strSQL, objCnn)
         Return dtCurrencyInfo
     End Function
     ''' <summary>
     ''' Narrows the list to one currency. Edit mode uses it to fill the form.
     ''' </summary>
     Function GetCurrencyInfo(ByVal groupId As Integer, ByVal Id As Integer) As DataTable
-        Dim strWhere As String = ""
+        Dim strSQL As String = ""
         Dim dtCurrencyInfo As New DataTable
-        strWhere = "SELECT * FROM exchangerate_currency a INNER JOIN exchangerate_exchangetable b ON a.CurrencyID=b.CurrencyID AND a.deleted=0 WHERE b.ExchangeGroupID = " & groupId & " AND b.CurrencyID=" & Id
-        dtCurrencyInfo = objDB.List(strWhere, objCnn)
+        strSQL = "SELECT * FROM exchangerate_currency a INNER JOIN exchangerate_exchangetable b ON a.CurrencyID=b.CurrencyID AND a.deleted=0 WHERE b.ExchangeGroupID = " & groupId & " AND b.CurrencyID=" & Id
+        dtCurrencyInfo = objDB.List(strSQL, objCnn)
         Return dtCurrencyInfo
     End Function
     Function InsertCurrencyInfo(ByVal groupId As Integer, ByVal currencyId As Integer, ByVal exchangeRate As Decimal, ByVal ratio As Decimal, ByRef ErrMsg As String) As Boolean
@@ -240,7 +240,7 @@ Partial Class ExchangeRate
     ''' CDec below can convert it, while "abc" stops here.
     ''' </summary>
     Protected Sub btAdd_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btAdd.Click
-        Dim sqlString As String = ""
+        Dim ErrMsg As String = ""
         If IsNumeric(txtExchangeRate.Text) = False Then
             ResultMsg.InnerHtml = "Please check ExchangeRate."
             txtExchangeRate.Focus()
@@ -260,8 +260,8 @@ Partial Class ExchangeRate
             ResultMsg.InnerHtml = "Please check currency name."
             Exit Sub
         End If
-        If InsertCurrencyInfo(CInt(ddlGroupName.SelectedValue), CInt(ddlCurrencyName.SelectedValue), CDec(txtExchangeRate.Text), CDec(txtRatio.Text), sqlString) = False Then
-            ResultMsg.InnerHtml = sqlString
+        If InsertCurrencyInfo(CInt(ddlGroupName.SelectedValue), CInt(ddlCurrencyName.SelectedValue), CDec(txtExchangeRate.Text), CDec(txtRatio.Text), ErrMsg) = False Then
+            ResultMsg.InnerHtml = ErrMsg
             Exit Sub
         Else
             ' Redirecting without the query string reopens the page in add mode on the session
@@ -277,7 +277,7 @@ Partial Class ExchangeRate
     ''' Same checks as Add. The row to change is found by the selected group and currency.
     ''' </summary>
     Protected Sub btUpdate_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btUpdate.Click
-        Dim sqlString As String = ""
+        Dim ErrMsg As String = ""
         If IsNumeric(txtExchangeRate.Text) = False Then
             ResultMsg.InnerHtml = "Please check ExchangeRate."
             txtExchangeRate.Focus()
@@ -296,8 +296,8 @@ Partial Class ExchangeRate
             ResultMsg.InnerHtml = "Please check currency name."
             Exit Sub
         End If
-        If UpdateCurrencyInfo(CInt(ddlGroupName.SelectedValue), CInt(ddlCurrencyName.SelectedValue), CDec(txtExchangeRate.Text), CDec(txtRatio.Text), sqlString) = False Then
-            ResultMsg.InnerHtml = sqlString
+        If UpdateCurrencyInfo(CInt(ddlGroupName.SelectedValue), CInt(ddlCurrencyName.SelectedValue), CDec(txtExchangeRate.Text), CDec(txtRatio.Text), ErrMsg) = False Then
+            ResultMsg.InnerHtml = ErrMsg
             Exit Sub
         Else
             Response.Redirect("ExchangeRate.aspx")
@@ -313,7 +313,7 @@ Partial Class ExchangeRate
             If dtMainCurrency.Rows.Count > 0 Then
                 If IsDBNull(dtMainCurrency.Rows(0).Item("currencyname")) = False Then
                     currencyInfo.InnerText = CStr(dtMainCurrency.Rows(0).Item("currencyname"))
-                    mainCurrentcy = CStr(dtMainCurrency.Rows(0).Item("currencyname"))
+                    mainCurrency = CStr(dtMainCurrency.Rows(0).Item("currencyname"))
                 End If
             End If
             ' Edit mode keeps only the edited currency, and only while the chosen group has a rate

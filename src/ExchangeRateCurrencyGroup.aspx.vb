@@ -25,7 +25,7 @@ Public Class ExchangeRateCurrencyGroup
                     btCancel.Visible = True
                     btAdd.Visible = False
                     Dim dt As New DataTable
-                    dt = GetCurrencyInfo(Request.QueryString("id"))
+                    dt = GetGroupInfo(Request.QueryString("id"))
                     txtCurrencyName.Text = dt.Rows(0).Item("ExchangeGroupName")
                     Dim startDate As Date = dt.Rows(0).Item("StartDate")
                     Dim endDate As Date = dt.Rows(0).Item("EndDate")
@@ -84,7 +84,7 @@ Public Class ExchangeRateCurrencyGroup
         Dim builder As StringBuilder = New StringBuilder
         Dim strSQL As String = ""
         Dim dt As New DataTable
-        dt = GetCurrencyInfo()
+        dt = GetGroupInfo()
         builder.Append("<table class=""blue""><tr><th>#</th><th>Group Name</th><th>Start Date</th><th>End Date</th><th>Currency</th><th>Edit</th><th>Apply To Shop</th></tr>")
         If dt.Rows.Count > 0 Then
             For index = 0 To dt.Rows.Count - 1
@@ -104,7 +104,7 @@ Public Class ExchangeRateCurrencyGroup
         OutputString.InnerHtml = strSQL
     End Sub
 
-    Public Function GetCurrencyInfo() As DataTable
+    Public Function GetGroupInfo() As DataTable
         Dim strSQL As String = ""
         Dim dt As New DataTable
         strSQL = "SELECT * FROM exchangerate_exchangegroup a INNER JOIN exchangerate_currency b ON a.MainCurrencyID=b.CurrencyID AND b.Deleted=0"
@@ -112,7 +112,7 @@ Public Class ExchangeRateCurrencyGroup
         Return dt
     End Function
 
-    Public Function GetCurrencyInfo(ByVal Id As Integer) As DataTable
+    Public Function GetGroupInfo(ByVal Id As Integer) As DataTable
         Dim strSQL As String = ""
         Dim dt As New DataTable
         strSQL = "SELECT * FROM exchangerate_exchangegroup a INNER JOIN exchangerate_currency b ON a.MainCurrencyID=b.CurrencyID AND b.Deleted=0 WHERE a.ExchangeGroupID=" & Id
@@ -120,7 +120,7 @@ Public Class ExchangeRateCurrencyGroup
         Return dt
     End Function
 
-    Public Function InsertCurrencyInfo(ByVal groupName As String, ByVal startDate As Date, ByVal toDate As Date, ByVal isMainCurrency As Integer, ByRef ErrMsg As String) As Boolean
+    Public Function InsertGroupInfo(ByVal groupName As String, ByVal startDate As Date, ByVal toDate As Date, ByVal mainCurrencyId As Integer, ByRef ErrMsg As String) As Boolean
         Dim strSQL As String = ""
         Dim dt As New DataTable
         Dim id As Integer = 0
@@ -139,7 +139,7 @@ Public Class ExchangeRateCurrencyGroup
             End If
 
 
-            strSQL = "INSERT INTO exchangerate_exchangegroup(ExchangeGroupID,ExchangeGroupName,MainCurrencyID,StartDate,EndDate,InsertDate,UpdateStaffID,UpdateDate) VALUES(" & id & ",'" & MySqlHelper.EscapeString(groupName) & "'," & isMainCurrency & "," & Utilitys.FormatDate(startDate) & "," & Utilitys.FormatDate(toDate) & "," & Utilitys.FormatDate(Now) & "," & staffId & "," & Utilitys.FormatDate(Now) & ");"
+            strSQL = "INSERT INTO exchangerate_exchangegroup(ExchangeGroupID,ExchangeGroupName,MainCurrencyID,StartDate,EndDate,InsertDate,UpdateStaffID,UpdateDate) VALUES(" & id & ",'" & MySqlHelper.EscapeString(groupName) & "'," & mainCurrencyId & "," & Utilitys.FormatDate(startDate) & "," & Utilitys.FormatDate(toDate) & "," & Utilitys.FormatDate(Now) & "," & staffId & "," & Utilitys.FormatDate(Now) & ");"
             objDB.sqlExecute(strSQL, objCnn)
 
             Return True
@@ -149,12 +149,12 @@ Public Class ExchangeRateCurrencyGroup
         End Try
     End Function
 
-    Public Function UpdateCurrencyInfo(ByVal id As Integer, ByVal groupName As String, ByVal startDate As Date, ByVal toDate As Date, ByVal isMainCurrency As Integer, ByRef ErrMsg As String) As Boolean
+    Public Function UpdateGroupInfo(ByVal id As Integer, ByVal groupName As String, ByVal startDate As Date, ByVal toDate As Date, ByVal mainCurrencyId As Integer, ByRef ErrMsg As String) As Boolean
         Dim strSQL As String = ""
 
 
         Try
-            strSQL = "update exchangerate_exchangegroup set ExchangeGroupName='" & MySqlHelper.EscapeString(groupName) & "',StartDate=" & Utilitys.FormatDate(startDate) & ",EndDate=" & Utilitys.FormatDate(toDate) & ",MainCurrencyID=" & isMainCurrency & ",UpdateStaffID=" & staffId & ",UpdateDate=" & Utilitys.FormatDate(Now) & " where ExchangeGroupID=" & id & ";"
+            strSQL = "update exchangerate_exchangegroup set ExchangeGroupName='" & MySqlHelper.EscapeString(groupName) & "',StartDate=" & Utilitys.FormatDate(startDate) & ",EndDate=" & Utilitys.FormatDate(toDate) & ",MainCurrencyID=" & mainCurrencyId & ",UpdateStaffID=" & staffId & ",UpdateDate=" & Utilitys.FormatDate(Now) & " where ExchangeGroupID=" & id & ";"
             objDB.sqlExecute(strSQL, objCnn)
             Return True
         Catch ex As Exception
@@ -165,7 +165,7 @@ Public Class ExchangeRateCurrencyGroup
 
     Protected Sub btAdd_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btAdd.Click
         Dim startDate As Date
-        Dim strSQL As String = ""
+        Dim ErrMsg As String = ""
 
 
         If txtCurrencyName.Text = "" Then
@@ -196,8 +196,8 @@ Public Class ExchangeRateCurrencyGroup
         End Try
 
 
-        If Not InsertCurrencyInfo(txtCurrencyName.Text, startDate, toDate, ddlCurrency.SelectedValue, strSQL) Then
-            ResultMsg.InnerHtml = strSQL
+        If Not InsertGroupInfo(txtCurrencyName.Text, startDate, toDate, ddlCurrency.SelectedValue, ErrMsg) Then
+            ResultMsg.InnerHtml = ErrMsg
         Else
             Response.Redirect("ExchangeRateCurrencyGroup.aspx")
         End If
@@ -209,7 +209,7 @@ Public Class ExchangeRateCurrencyGroup
 
     Protected Sub btUpdate_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btUpdate.Click
         Dim startDate As Date
-        Dim strSQL As String = ""
+        Dim ErrMsg As String = ""
         If txtCurrencyName.Text = "" Then
             ResultMsg.InnerHtml = "Please check group name."
             txtCurrencyName.Focus()
@@ -237,8 +237,8 @@ Public Class ExchangeRateCurrencyGroup
             Exit Sub
         End Try
 
-        If Not UpdateCurrencyInfo(Request.QueryString("id"), txtCurrencyName.Text, startDate, toDate, ddlCurrency.SelectedValue, strSQL) Then
-            ResultMsg.InnerHtml = strSQL
+        If Not UpdateGroupInfo(Request.QueryString("id"), txtCurrencyName.Text, startDate, toDate, ddlCurrency.SelectedValue, ErrMsg) Then
+            ResultMsg.InnerHtml = ErrMsg
         Else
             Response.Redirect("ExchangeRateCurrencyGroup.aspx")
         End If

@@ -121,22 +121,22 @@ Partial Class MappingSupplierMaterialCode
         Dim sb As New StringBuilder
         Dim outputText As String = ""
 
-        Dim dtln As New DataTable
-        dtln = getMappingMaterials(ddlGroupMaterials.SelectedValue, ddlDeptMaterials.SelectedValue)
+        Dim dtMaterials As New DataTable
+        dtMaterials = getMappingMaterials(ddlGroupMaterials.SelectedValue, ddlDeptMaterials.SelectedValue)
 
         sb.Append("<table class=""blue"">" _
                   & "<tr><th style=""width:5%;"">#</th><th style=""width:10%;"">รหัสวัตถุดิบ</th><th>ชื่อวัตถุดิบ</th><th style=""width:20%;"">รหัสวัตถุดิบผู้จัดจำหน่าย</th></tr>")
-        If dtln.Rows.Count > 0 Then
-            For i As Integer = 0 To dtln.Rows.Count - 1
+        If dtMaterials.Rows.Count > 0 Then
+            For i As Integer = 0 To dtMaterials.Rows.Count - 1
                 sb.Append("<tr>")
                 sb.Append("<td align=""center"">" & i + 1 & "</td>")
-                sb.Append("<td>" & HtmlText(dtln.Rows(i)("materialcode")) & "</td>")
-                sb.Append("<td>" & HtmlText(dtln.Rows(i)("materialname")) & "</td>")
+                sb.Append("<td>" & HtmlText(dtMaterials.Rows(i)("materialcode")) & "</td>")
+                sb.Append("<td>" & HtmlText(dtMaterials.Rows(i)("materialname")) & "</td>")
                 ' Field names carry the row index i, which btnUpdateMapping_Click reads back as
                 ' txt_p_i and hdf_p_i. The hidden field holds the material code that the typed
                 ' value belongs to.
-                sb.Append("<td align=""center""><input class=""txtMV"" name=""txt_p_" & i & """ type=""text"" id=""txt_p_" & i & "_" & HtmlText(dtln.Rows(i)("materialid")) & """ style=""width:100%;"" value=""" & HtmlText(dtln.Rows(i)("suppliermaterialcode")) _
-                                        & """><input name=""hdf_p_" & i & """ type=""hidden"" id=""hdf_p_" & i & """ value=""" & HtmlText(dtln.Rows(i)("materialcode")) & """></td>")
+                sb.Append("<td align=""center""><input class=""txtMV"" name=""txt_p_" & i & """ type=""text"" id=""txt_p_" & i & "_" & HtmlText(dtMaterials.Rows(i)("materialid")) & """ style=""width:100%;"" value=""" & HtmlText(dtMaterials.Rows(i)("suppliermaterialcode")) _
+                                        & """><input name=""hdf_p_" & i & """ type=""hidden"" id=""hdf_p_" & i & """ value=""" & HtmlText(dtMaterials.Rows(i)("materialcode")) & """></td>")
 
                 sb.Append("</tr>")
             Next
@@ -144,7 +144,7 @@ Partial Class MappingSupplierMaterialCode
 
         ' This tells the postback how many indexed rows to read, and it is written as 0 when there
         ' are no rows.
-        sb.Append("<input name=""hdftotalrecord"" type=""hidden"" id=""hdftotalrecord"" value=""" & dtln.Rows.Count & """>")
+        sb.Append("<input name=""hdftotalrecord"" type=""hidden"" id=""hdftotalrecord"" value=""" & dtMaterials.Rows.Count & """>")
         sb.Append("</table>")
 
         outputText = sb.ToString

@@ -199,7 +199,7 @@ Public Class SynMasterMembers
 
     End Sub
 
-    Private Sub ValreMexs_Unload(sender As Object, e As System.EventArgs) Handles Me.Unload
+    Private Sub SynMasterMembers_Unload(sender As Object, e As System.EventArgs) Handles Me.Unload
         objCnn.Close()
     End Sub
 End Class
