@@ -94,7 +94,7 @@ Partial Class ExchangeRate
         ddlCurrencyName.DataBind()
         If dtCurrencyInfo.Rows.Count = 0 Then
             ddlCurrencyName.Items.Insert(0, "-- select --")
-            ddlCurrencyName.Items(0).Value = CStr(0)
+            ddlCurrencyName.Items(0).Value = "0"
         End If
     End Sub
     ''' <summary>
@@ -122,7 +122,7 @@ Partial Class ExchangeRate
         ' The placeholder value 0 is what the click handlers test to block a save.
         If dt.Rows.Count = 0 Then
             ddlCurrencyName.Items.Insert(0, "-- select --")
-            ddlCurrencyName.Items(0).Value = CStr(0)
+            ddlCurrencyName.Items(0).Value = "0"
         End If
     End Sub
     Sub getGroupCurrency()
@@ -136,7 +136,7 @@ Partial Class ExchangeRate
         ddlGroupName.DataBind()
         If dt.Rows.Count = 0 Then
             ddlGroupName.Items.Insert(0, "-- select --")
-            ddlGroupName.Items(0).Value = CStr(0)
+            ddlGroupName.Items(0).Value = "0"
         End If
 
         ' Insert and update store the group in the session, so after their redirect the page
@@ -162,7 +162,6 @@ Partial Class ExchangeRate
     Sub ShowReport()
         Dim dt As New DataTable
         Dim code As New Text.StringBuilder
-        Dim html As String = ""
 
         ' Lists every rated currency of the selected group, leaving out deleted currencies.
         dt = GetCurrencyInfo(CInt(ddlGroupName.SelectedValue))
@@ -173,7 +172,7 @@ Partial Class ExchangeRate
             For i As Integer = 0 To dt.Rows.Count - 1
                 code.Append("<tr>")
                 ' Row numbers start at 1 for display.
-                code.Append("<td align=""center"">" & CInt(i + 1) & ".</td>")
+                code.Append("<td align=""center"">" & i + 1 & ".</td>")
                 code.Append("<td align=""right"">" & dt.Rows(i).Item("MainCurrencyRatio") & "</td>")
                 code.Append("<td>" & dt.Rows(i).Item("CurrencyShortName") & " (" & dt.Rows(i).Item("CurrencyName") & ")</td>")
                 code.Append("<td align=""right"">" & dt.Rows(i).Item("ExchangeRate") & "</td>")
@@ -186,8 +185,7 @@ Partial Class ExchangeRate
         End If
         code.Append("</table>")
 
-        html = code.ToString
-        OutputString.InnerHtml = html
+        OutputString.InnerHtml = code.ToString
 
     End Sub
     Function GetCurrencyInfo(ByVal groupId As Integer) As DataTable

@@ -40,7 +40,6 @@ Public Class ExchangeRateCurrency
 
     Sub ShowReport()
         Dim sbTable As New System.Text.StringBuilder
-        Dim OutputTable As String = ""
 
         Dim oDtb As New DataTable
         oDtb = GetCurrencyInfo()
@@ -59,8 +58,7 @@ Public Class ExchangeRateCurrency
             Next
         End If
         sbTable.Append("</table>")
-        OutputTable = sbTable.ToString
-        OutputString.InnerHtml = OutputTable
+        OutputString.InnerHtml = sbTable.ToString
     End Sub
 
     Function GetCurrencyInfo() As DataTable

@@ -82,7 +82,6 @@ Public Class ExchangeRateCurrencyGroup
 
     Public Sub ShowReport()
         Dim builder As StringBuilder = New StringBuilder
-        Dim strSQL As String = ""
         Dim dt As New DataTable
         dt = GetGroupInfo()
         builder.Append("<table class=""blue""><tr><th>#</th><th>Group Name</th><th>Start Date</th><th>End Date</th><th>Currency</th><th>Edit</th><th>Apply To Shop</th></tr>")
@@ -100,8 +99,7 @@ Public Class ExchangeRateCurrencyGroup
             Next
         End If
         builder.Append("</table>")
-        strSQL = builder.ToString
-        OutputString.InnerHtml = strSQL
+        OutputString.InnerHtml = builder.ToString
     End Sub
 
     Public Function GetGroupInfo() As DataTable

@@ -51,7 +51,6 @@ Public Class MappingDatabaseBrand
 
 
         Dim strList As New StringBuilder
-        Dim OutputString As String = ""
         Dim ObjDT As New DataTable
         ObjDT = GetBrandInfo()
 
@@ -84,8 +83,7 @@ Public Class MappingDatabaseBrand
             Next
         End If
         strList.Append("</table>")
-        OutputString = strList.ToString
-        Me.OutputString.InnerHtml = OutputString
+        OutputString.InnerHtml = strList.ToString
     End Sub
 
     Public Function GetBrandInfo() As DataTable

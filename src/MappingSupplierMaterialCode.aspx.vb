@@ -119,7 +119,6 @@ Partial Class MappingSupplierMaterialCode
 
     Sub ShowReport()
         Dim sb As New StringBuilder
-        Dim outputText As String = ""
 
         Dim dtMaterials As New DataTable
         dtMaterials = getMappingMaterials(ddlGroupMaterials.SelectedValue, ddlDeptMaterials.SelectedValue)
@@ -147,8 +146,7 @@ Partial Class MappingSupplierMaterialCode
         sb.Append("<input name=""hdftotalrecord"" type=""hidden"" id=""hdftotalrecord"" value=""" & dtMaterials.Rows.Count & """>")
         sb.Append("</table>")
 
-        outputText = sb.ToString
-        OutputString.InnerHtml = outputText
+        OutputString.InnerHtml = sb.ToString
 
     End Sub
 

@@ -133,11 +133,8 @@ Public Class SynMasterMembers
 
         dic = New Dictionary(Of String, String)
         For i = 0 To tableName.Length - 1
-            tb = tableName(i).ToString
-            tmpSql = ""
-            If tmpSql = "" Then
-                tmpSql = String.Format("SELECT * FROM `{0}`;", tb)
-            End If
+            tb = tableName(i)
+            tmpSql = String.Format("SELECT * FROM `{0}`;", tb)
             dic.Add(tb, tmpSql)
         Next
 
@@ -181,14 +178,14 @@ Public Class SynMasterMembers
                 txtResultText.Text = tmpMessage
             End If
             '############################################################################################
-            strSQL_log = strSQL_log & "values('" & strGUID.ToString() & "',7," & _
+            strSQL_log = strSQL_log & "values('" & strGUID & "',7," & _
                 CLRUtility.Utilitys.FormatDateTime(DateTime.Now) & ",1,'" & _
-                MySqlHelper.EscapeString(tmpMessage.ToString()) & "'," & actionAtShop & ");"
+                MySqlHelper.EscapeString(tmpMessage) & "'," & actionAtShop & ");"
 
             objDB.sqlExecute(strSQL_log, objCnn)
 
         Catch ex As Exception
-            strSQL_log = strSQL_log & "values('" & strGUID.ToString() & "',7," & _
+            strSQL_log = strSQL_log & "values('" & strGUID & "',7," & _
                 CLRUtility.Utilitys.FormatDateTime(DateTime.Now) & ",1,'" & _
                 MySqlHelper.EscapeString(ex.Message) & "'," & actionAtShop & ");"
 

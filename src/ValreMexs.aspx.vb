@@ -117,7 +117,7 @@ Partial Class ValreMexs
     Private Function GetTableSql() As Dictionary(Of String, String)
 
         Dim strTable As String()
-        Dim Table As Integer
+        Dim i As Integer
         Dim strSql As String = ""
         Dim strTableName As String
 
@@ -132,14 +132,10 @@ Partial Class ValreMexs
 
         Dim _keepCond As New Dictionary(Of String, String)
 
-        For Table = 0 To strTable.Length - 1
-            strTableName = strTable(Table).ToString()
+        For i = 0 To strTable.Length - 1
+            strTableName = strTable(i)
 
-            strSql = ""
-
-            If strSql = "" Then
-                strSql = String.Format("SELECT * FROM `{0}`;", strTableName)
-            End If
+            strSql = String.Format("SELECT * FROM `{0}`;", strTableName)
             _keepCond.Add(strTableName, strSql)
         Next
 
